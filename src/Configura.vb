@@ -311,6 +311,8 @@ Public Class Configura
         ' Runs after all controls are added because it positions the colour buttons and sizes the
         ' form from the real Left and Width values of the placed controls.
         ConfiguraOggetti()
+        ' Checking the starting mode above is no user's edit.
+        bModifica = False
 
 
         ' The combo is bound only when the archive file exists; otherwise it stays unbound until
@@ -327,6 +329,7 @@ Public Class Configura
         If RicercaDaMenu Then
             If GestioneOrariConfigurazione.dtArchivio.Rows.Count > 0 Then
                 RicercaOrario()
+                bModifica = False
             Else
                 Me.Visible = True
             End If
@@ -587,8 +590,7 @@ Public Class Configura
                         txtCodice.Text = GestioneOrariConfigurazione.GetFreeNumber.ToString
                     End If
 
-                    ' The row is added before validation, so it is in dtArchivio even if
-                    ' SalvataggioDati then returns False.
+                    ' The row is added before validation; a refused one is removed again below.
                     RowOrario = GestioneOrariConfigurazione.dtArchivio.Rows.Add()
                 End If
 
@@ -620,6 +622,10 @@ Public Class Configura
                     ' the next PRECEDENTE or SUCCESSIVO starts from it.
                     cmbOrariMuovi.Text = txtCodice.Text()
 
+                ElseIf IsDBNull(RowOrario("Codice")) Then
+                    ' A refused new record leaves no row behind, and the next save takes a code again.
+                    GestioneOrariConfigurazione.dtArchivio.Rows.Remove(RowOrario)
+                    txtCodice.Text = String.Empty
                 End If
 
                 ' The table is written out whether or not SalvataggioDati succeeded.
