@@ -59,6 +59,7 @@ Module Banco
     ''' Types Testo into the description as a user who enters the field and types its last key.
     ''' </summary>
     Public Sub Digita(ByVal Finestra As Configura, ByVal Testo As String)
+        CType(Campo(Finestra, "btnAnnulla"), Button).Focus()
         Descrizione(Finestra).Focus()
         Application.DoEvents()
         Descrizione(Finestra).Text = Testo
@@ -69,10 +70,12 @@ Module Banco
         Return Campo(Finestra, "txtDescrizione")
     End Function
 
-    Public Sub Salva(ByVal Finestra As Configura, ByVal Testo As String)
-        Tasto(Finestra, Keys.F2)
-        Descrizione(Finestra).Text = Testo
-        Tasto(Finestra, Keys.F3)
+    Public Sub Salva(ByVal Finestra As Configura, ByVal ParamArray Testi() As String)
+        For Each Testo As String In Testi
+            Tasto(Finestra, Keys.F2)
+            Descrizione(Finestra).Text = Testo
+            Tasto(Finestra, Keys.F3)
+        Next
     End Sub
 
     Public Sub Rispondi(ByVal ParamArray Azioni() As Action(Of Form))

@@ -16,14 +16,15 @@ Namespace Global.Configurazioni
 
         ''' <summary>
         ''' Reads the archive file unless the table is already loaded, and returns a live view of the
-        ''' records in code order: those whose description contains Descrizione (all when it is
-        ''' empty), narrowed to the default ones, to those with a residual, to those calculated in
-        ''' days or to those in hours and minutes where the flags ask it.
+        ''' records in code order: those with a code (a row added for a new record has none until it
+        ''' is saved) whose description contains Descrizione (all when it is empty), narrowed to the
+        ''' default ones, to those with a residual, to those calculated in days or to those in hours
+        ''' and minutes where the flags ask it.
         ''' </summary>
         Public Function Load(ByVal Descrizione As String, ByVal SoloDefault As Boolean, ByVal SoloResiduo As Boolean, ByVal SoloGiorni As Boolean, ByVal SoloOreMinuti As Boolean) As DataView
             If dtArchivio.Columns.Count = 0 Then dtArchivio.ReadXml(FileArchivio)
 
-            Dim Filtri As New List(Of String)
+            Dim Filtri As New List(Of String) From {"Codice IS NOT NULL"}
             ' In a LIKE pattern the wildcards and brackets stand for themselves only inside brackets.
             If Descrizione.Length > 0 Then Filtri.Add("Descrizione LIKE '*" & String.Concat(Descrizione.Select(Function(c) If("*%[]".Contains(c), "[" & c & "]", If(c = "'"c, "''", c.ToString)))) & "*'")
             If SoloDefault Then Filtri.Add("HasDefault = True")
