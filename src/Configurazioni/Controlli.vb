@@ -124,7 +124,7 @@ Namespace Global.Configurazioni
     ''' </summary>
     Public Class MyObjDefinition
         Public Shared objActiveControl As New MyObjDefinition
-        Public Oggetto As Control = New Control
+        Public Oggetto As Control
         Public OldValue As String = ""
     End Class
 
