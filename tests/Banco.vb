@@ -1,5 +1,3 @@
-Imports System.Reflection
-
 ''' <summary>
 ''' Drives the window as its user does: function keys, toolbar buttons and typing go through the
 ''' form's own event methods, and each dialog that an action opens is answered by the next of the
@@ -7,7 +5,7 @@ Imports System.Reflection
 ''' </summary>
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 Module Banco
-    Private Const Nascosti As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
+    Private Const Nascosti As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
     Public ReadOnly Dialoghi As New List(Of String)
     Private ReadOnly Risposte As New Queue(Of Action(Of Form))
     <ThreadStatic> Private Orologio As Timer
@@ -107,7 +105,7 @@ Module Banco
         Dim Dialogo As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(Aperto) Aperto.Modal AndAlso Aperto.Tag Is Nothing)
         If Dialogo Is Nothing Then Return
         Dialogo.Tag = Dialogo.Text
-        Dim Messaggio As FieldInfo = Dialogo.GetType.GetField("msgbox_text", Nascosti)
+        Dim Messaggio As Reflection.FieldInfo = Dialogo.GetType.GetField("msgbox_text", Nascosti)
         Dialoghi.Add(Dialogo.Text & ": " & If(Messaggio Is Nothing, "", Messaggio.GetValue(Dialogo)))
         If Risposte.Count = 0 Then Dialogo.DialogResult = DialogResult.No Else Risposte.Dequeue()(Dialogo)
     End Sub

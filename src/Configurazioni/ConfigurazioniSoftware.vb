@@ -1,6 +1,3 @@
-Imports System.Configuration
-Imports System.IO
-
 Namespace Global.Configurazioni
 
     ''' <summary>
@@ -15,7 +12,7 @@ Namespace Global.Configurazioni
         ''' Each line of Lingue.txt: index, Italian text, English text, separated by tabs.
         ''' </summary>
         Private Shared ReadOnly Descrizioni As Dictionary(Of Integer, String()) = _
-            File.ReadAllLines(Path.Combine(CartellaProgramma, "Lingue.txt")).Select(Function(Riga) Riga.Split(ControlChars.Tab)).ToDictionary(Function(Campi) CInt(Campi(0)))
+            IO.File.ReadAllLines(IO.Path.Combine(CartellaProgramma, "Lingue.txt")).Select(Function(Riga) Riga.Split(ControlChars.Tab)).ToDictionary(Function(Campi) CInt(Campi(0)))
 
         Public ReadOnly CurrentOptions As New Opzioni
         Public ReadOnly imlStandard As New ImageList
@@ -28,10 +25,10 @@ Namespace Global.Configurazioni
             Public LinguaUtente As String = Impostazione("LinguaUtente", "ITALIANO")
             Public FileSfondo As String = Impostazione("FileSfondo", "")
             Public FileHelp As String = Impostazione("FileHelp", "Orari.chm")
-            Public CartellaArchivi As String = Path.Combine(CartellaProgramma, Impostazione("CartellaArchivi", ""))
+            Public CartellaArchivi As String = IO.Path.Combine(CartellaProgramma, Impostazione("CartellaArchivi", ""))
 
             Private Shared Function Impostazione(ByVal Nome As String, ByVal Predefinito As String) As String
-                Return If(ConfigurationManager.AppSettings(Nome), Predefinito)
+                Return If(Configuration.ConfigurationManager.AppSettings(Nome), Predefinito)
             End Function
         End Class
 
