@@ -107,6 +107,12 @@ Module Banco
         Dialogo.Tag = Dialogo.Text
         Dim Messaggio As Reflection.FieldInfo = Dialogo.GetType.GetField("msgbox_text", Nascosti)
         Dialoghi.Add(Dialogo.Text & ": " & If(Messaggio Is Nothing, "", Messaggio.GetValue(Dialogo)))
-        If Risposte.Count = 0 Then Dialogo.DialogResult = DialogResult.No Else Risposte.Dequeue()(Dialogo)
+        Try
+            If Risposte.Count = 0 Then Dialogo.DialogResult = DialogResult.No Else Risposte.Dequeue()(Dialogo)
+        Catch Errore As Exception
+            ' A failing answer closes its dialog, so that the test goes on to fail instead of waiting.
+            Dialoghi.Add(Errore.Message)
+            Dialogo.Close()
+        End Try
     End Sub
 End Module
