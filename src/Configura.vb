@@ -400,6 +400,8 @@ Public Class Configura
             End If
         End If
 
+        ' The background image keeps its file until it is disposed.
+        If Me.BackgroundImage IsNot Nothing Then Me.BackgroundImage.Dispose()
         Me.Dispose()
 
     End Sub
@@ -903,6 +905,7 @@ Public Class Configura
                 ElseIf sender Is btnColoreTesto Then
                     txtColore.ForeColor = .Color
                 End If
+                bModifica = True
             End If
 
         End With
