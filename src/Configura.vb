@@ -385,7 +385,7 @@ Public Class Configura
 
     End Sub
 
-    Private Sub Dipendenti_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub Orari_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         ' Answering No to the unsaved-changes question cancels the close and leaves the form open
         ' with its edits.
         If bModifica Then
