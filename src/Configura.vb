@@ -622,7 +622,7 @@ Public Class Configura
 
                     ' Setting the combo text to the saved code moves the cursor to this record, so
                     ' the next PRECEDENTE or SUCCESSIVO starts from it.
-                    cmbOrariMuovi.Text = txtCodice.Text()
+                    cmbOrariMuovi.Text = txtCodice.Text
 
                 ElseIf IsDBNull(RowOrario("Codice")) Then
                     ' A refused new record leaves no row behind, and the next save takes a code again.
@@ -852,7 +852,7 @@ Public Class Configura
     Private Sub RicercaOrario()
         If bEsisteArchivio Then
             With New Global.Ricerca.Orari
-                CType(Me, Form).Visible = False
+                Me.Visible = False
                 .ConfigurazioniSoftware = ConfigurazioniSoftware
                 .dtOrari = GestioneOrariConfigurazione.dtArchivio
                 .ShowDialog()
@@ -873,9 +873,9 @@ Public Class Configura
                         ' from it.
                         cmbOrariMuovi.Text = txtCodice.Text
                     End If
-                    CType(Me, Form).Visible = True
+                    Me.Visible = True
                 Else
-                    CType(Me, Form).Close()
+                    Me.Close()
 
                 End If
                 .Dispose()
