@@ -504,12 +504,9 @@ Public Class Configura
     End Sub
 
     Private Sub tlbStandard_ButtonClick(ByVal sender As Object, ByVal e As ToolBarButtonClickEventArgs) Handles tlbStandard.ButtonClick
-        Dim NomeTastoImgList As String
-
         ' The button's Tag, set in Load, selects the action; HELP is handled here directly because
         ' FunzioniToolbar has no case for it.
-        NomeTastoImgList = e.Button.Tag.ToString
-        Select Case NomeTastoImgList
+        Select Case e.Button.Tag.ToString
             Case "NUOVO"
                 FunzioniToolbar("NUOVO")
             Case "SALVA"
