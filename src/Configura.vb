@@ -455,15 +455,15 @@ Public Class Configura
         btnColoreTesto.Left = btnColoreSfondo.Left + btnColoreSfondo.Width + 10 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo
         btnColoreTesto.Top = btnColoreSfondo.Top
 
-        ' Left becomes the right edge of whichever is wider, the description box or the pair of
+        ' BordoDestro is the right edge of whichever is wider, the description box or the pair of
         ' colour buttons, and the cancel button is right-aligned to that edge.
-        Dim Left As Integer = txtDescrizione.Left + txtDescrizione.Width
-        If (btnColoreTesto.Left + btnColoreTesto.Width) > Left Then
-            Left = btnColoreTesto.Left + btnColoreTesto.Width
+        Dim BordoDestro As Integer = txtDescrizione.Left + txtDescrizione.Width
+        If (btnColoreTesto.Left + btnColoreTesto.Width) > BordoDestro Then
+            BordoDestro = btnColoreTesto.Left + btnColoreTesto.Width
         End If
 
         btnAnnulla.Top = txtColore.Top + txtColore.Height + 20 * ConfigurazioniSoftware.Constants.Screen.Height_FattoreMoltiplicativo
-        btnAnnulla.Left = Left - btnAnnulla.Width
+        btnAnnulla.Left = BordoDestro - btnAnnulla.Width
 
         ' The form size is derived from the cancel button's position plus fixed margins, so moving
         ' any control above it changes the window size.
