@@ -92,8 +92,8 @@ Public Class Configura
     ''' </summary>
     Private bEsisteArchivio As Boolean = False
     ''' <summary>
-    ''' Dirty flag: it is set by typing or by changing the calculation mode, and cleared after every
-    ''' load, save, discard or delete.
+    ''' Dirty flag: it is set by typing, by changing the calculation mode or by choosing a colour, and
+    ''' cleared after every load, save, discard or delete.
     ''' </summary>
     Private bModifica As Boolean
 
